@@ -365,7 +365,7 @@ Public Class FirstStep
 								'print name and Qty
 								If Name.Length Mod 14 = 0 Then
 									HeaderString = ""
-									HeaderString = LTrim(Name.Substring(firstInd, amcount))
+									HeaderString = LTrim(Name.Substring(firstInd, amcount)).PadRight(15)
 									HeaderString += nodedbdnl.Attributes("Quantity").Value.ToString.PadLeft(3)
 									HeaderString += nodedbdnl.Attributes("EANCode").Value.ToString.PadLeft(14)
 									HeaderString += nodedbdnl.Attributes("MRPTotal").Value.ToString.PadLeft(8)

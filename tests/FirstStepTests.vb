@@ -75,4 +75,29 @@ INSERT INTO TransferOutLine VALUES ('2026-12-16', 9, 4, 1, 1, 'Tea', '8904', 1, 
 			"", "", "", "", "", "", "", "", ""
 		}, Printout(7))
 	End Sub
+
+	<Fact>
+	Public Sub ReportsTheStepWhereAPrintFails()
+		Dim result As String = Print(1, 99, 7)
+		Assert.EndsWith("- Error In FirstStep Print : 6", result)
+		Assert.False(File.Exists(Path.Combine(folder, "out", "TO7.Txt")))
+	End Sub
+
+	<Fact>
+	Public Sub PrintsEachFormOfTheStoreLinesAndAlignsWrappedNames()
+		Assert.Equal("1", Print(3, 2, 8))
+		Dim lines As String() = Printout(8)
+		Assert.Equal("                 Nashik", lines(1))
+		Assert.Equal("             MOBILE -91234", lines(2))
+		Assert.Equal("                  CST-C3", lines(3))
+		Assert.Equal("ABCDEFGHIJKLMN", lines(10))
+		Assert.Equal("OPQRSTUVWXYZ12   3          8903   15.00", lines(11))
+
+		Assert.Equal("1", Print(4, 1, 9))
+		lines = Printout(9)
+		Assert.Equal("            Pincode - 400001", lines(1))
+		Assert.Equal("           LANDLINE -022-777", lines(2))
+		Assert.Equal("               TIN NO-T4", lines(3))
+		Assert.Equal("", lines(4))
+	End Sub
 End Class
