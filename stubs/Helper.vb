@@ -25,13 +25,7 @@ Namespace Fennoren.Web.Help
 
 		''' <summary>The quantity format of the store, from its QuantityPrecision.</summary>
 		Public Shared Function GetPrecision4XtraReportQty(ByVal dbcon As DbConnection, ByVal forReport As Boolean, ByVal storeCode As Integer, ByVal forTerminal As Boolean, ByVal terminalNumber As Object, ByVal forUser As Boolean, ByVal userCode As Object) As String
-			Using cmd As DbCommand = dbcon.CreateCommand()
-				cmd.CommandText = "SELECT QuantityPrecision FROM Store WHERE StoreCode = @StoreCode"
-				AddParameter(cmd, "@StoreCode", storeCode)
-				Dim precision As Object = cmd.ExecuteScalar()
-				If precision Is Nothing Then Throw New ApplicationException("No store " & storeCode)
-				Return GetPrecision4FormatFnc(Convert.ToInt32(precision))
-			End Using
+			Return GetPrecision4FormatFnc(GetStorePrecision(dbcon, "QuantityPrecision", storeCode))
 		End Function
 
 		''' <summary>The parent folder of the running program's folder.</summary>
@@ -41,6 +35,17 @@ Namespace Fennoren.Web.Help
 
 		Public Shared Function Format2MMDDYYYY(ByVal value As Date) As String
 			Return value.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture)
+		End Function
+
+		''' <summary>One precision column of the store's row; fails when there is no such store.</summary>
+		Friend Shared Function GetStorePrecision(ByVal dbcon As DbConnection, ByVal column As String, ByVal storeCode As Integer) As Integer
+			Using cmd As DbCommand = dbcon.CreateCommand()
+				cmd.CommandText = "SELECT " & column & " FROM Store WHERE StoreCode = @StoreCode"
+				AddParameter(cmd, "@StoreCode", storeCode)
+				Dim precision As Object = cmd.ExecuteScalar()
+				If precision Is Nothing Then Throw New ApplicationException("No store " & storeCode)
+				Return Convert.ToInt32(precision)
+			End Using
 		End Function
 
 		Friend Shared Sub AddParameter(ByVal cmd As DbCommand, ByVal name As String, ByVal value As Object)

@@ -11,13 +11,7 @@ Namespace Fennoren.Shopaid.Data4Sql
 		Public Sub New(ByVal filter As String, ByVal dbcon As DbConnection)
 			Dim parts As String() = filter.Split("="c)
 			If parts.Length <> 2 OrElse parts(0).Trim() <> "StoreCode" Then Throw New ArgumentException("Unsupported store filter: " & filter)
-			Using cmd As DbCommand = dbcon.CreateCommand()
-				cmd.CommandText = "SELECT AmountPrecision FROM Store WHERE StoreCode = @StoreCode"
-				Helper.AddParameter(cmd, "@StoreCode", Integer.Parse(parts(1)))
-				Dim value As Object = cmd.ExecuteScalar()
-				If value Is Nothing Then Throw New ApplicationException("No store for " & filter)
-				Precision = Convert.ToInt32(value)
-			End Using
+			Precision = Helper.GetStorePrecision(dbcon, "AmountPrecision", Integer.Parse(parts(1)))
 		End Sub
 	End Class
 End Namespace
