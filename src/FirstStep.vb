@@ -333,11 +333,10 @@ Public Class FirstStep
 			'**************************************************
 			Dim nodedbdnl As XmlNode
 			Dim Name As String
-			Dim nameLen, firstInd, amcount As Integer
+			Dim nameLines, firstInd, chunkLength As Integer
 			step1 = "11"
-			' amcount is the chunk length used when a product name is wrapped. It has to stay
-			' equal to the literal 14 used below.
-			amcount = 14
+			' chunkLength is the number of characters of a product name on each wrapped line.
+			chunkLength = 14
 			For Each nodedbdnl In DBDNL
 
 				firstInd = 0
@@ -345,50 +344,50 @@ Public Class FirstStep
 
 				' Number of 14-character lines the name needs. For example, a 30-character
 				' name gives Ceiling(30 / 14) = 3.
-				nameLen = Math.Ceiling(Name.Length / 14)
+				nameLines = Math.Ceiling(Name.Length / chunkLength)
 
 				'If ProductNamecompletesin 14 length then print name and Qty
 				'Else    Print name and a few other information 
-				If Name.Length > 14 Then
+				If Name.Length > chunkLength Then
 					'If Name.Length Mod 14 = 0 Then print name and Qty     Else Print special case
 					Dim Tstep As Integer
-					For Tstep = 1 To nameLen
+					For Tstep = 1 To nameLines
 						Try
-							If Tstep <> nameLen Then
+							If Tstep <> nameLines Then
 								HeaderString = ""
 								' LTrim drops any space at a chunk boundary, so a continuation
 								' line does not start indented.
-								HeaderString = LTrim(Name.Substring(firstInd, amcount))
+								HeaderString = LTrim(Name.Substring(firstInd, chunkLength))
 								streamWriter.WriteLine(HeaderString)
-								firstInd = firstInd + 14
-							ElseIf Tstep = nameLen Then
+								firstInd = firstInd + chunkLength
+							ElseIf Tstep = nameLines Then
 								'print name and Qty
-								If Name.Length Mod 14 = 0 Then
+								If Name.Length Mod chunkLength = 0 Then
 									HeaderString = ""
-									HeaderString = LTrim(Name.Substring(firstInd, amcount)).PadRight(15)
+									HeaderString = LTrim(Name.Substring(firstInd, chunkLength)).PadRight(15)
 									HeaderString += nodedbdnl.Attributes("Quantity").Value.ToString.PadLeft(3)
 									HeaderString += nodedbdnl.Attributes("EANCode").Value.ToString.PadLeft(14)
 									HeaderString += nodedbdnl.Attributes("MRPTotal").Value.ToString.PadLeft(8)
 									streamWriter.WriteLine(HeaderString)
-									firstInd = firstInd + 14
+									firstInd = firstInd + chunkLength
 								Else
 									HeaderString = ""
 									' When the last chunk is shorter than 14,
-									' Substring(firstInd, 14) throws here. The Catch below
+									' Substring(firstInd, chunkLength) throws here. The Catch below
 									' then writes the remainder together with the item values.
-									HeaderString = LTrim(Name.Substring(firstInd, amcount))
+									HeaderString = LTrim(Name.Substring(firstInd, chunkLength))
 									streamWriter.WriteLine(HeaderString)
-									firstInd = firstInd + 14
+									firstInd = firstInd + chunkLength
 								End If
 							End If
 						Catch ex As Exception
 							HeaderString = ""
-							Dim lastWord As Integer
+							Dim lastChunkLength As Integer
 							' The remainder is the final Length Mod 14 characters. For a
 							' 30-character name that is the last 2 characters, padded to 15 so
 							' the Qty column lines up.
-							lastWord = Name.Length Mod 14
-							HeaderString = LTrim(Name.Substring(Name.Length - lastWord, lastWord)).PadRight(15)
+							lastChunkLength = Name.Length Mod chunkLength
+							HeaderString = LTrim(Name.Substring(Name.Length - lastChunkLength, lastChunkLength)).PadRight(15)
 							HeaderString += nodedbdnl.Attributes("Quantity").Value.ToString.PadLeft(3)
 							HeaderString += nodedbdnl.Attributes("EANCode").Value.ToString.PadLeft(14)
 							HeaderString += nodedbdnl.Attributes("MRPTotal").Value.ToString.PadLeft(8)
