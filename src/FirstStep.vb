@@ -122,7 +122,7 @@ Public Class FirstStep
 	Public Function CreatePrint() As Object Implements ITOPrint.CreatePrint
 		Dim streamWriter As StreamWriter = Nothing
 		Dim fs As FileStream = Nothing
-		Dim CT As String = ""
+		Dim TStoreInfo As String = ""
 		Dim StoreXmlNode, TStoreXmlNode As XmlNode
 		Dim StoreXmlDoc, TStoreXmlDoc As XmlDocument
 		TStoreXmlDoc = Nothing
@@ -140,8 +140,8 @@ Public Class FirstStep
 		Dim Transferout_Detail As XmlDocument
 		Dim Transferout_Header As XmlDocument
 
-		Dim DBH As XmlNode
-		Dim DBDNL As XmlNodeList
+		Dim HeaderXmlNode As XmlNode
+		Dim DetailXmlNodes As XmlNodeList
 		' The connection is closed in Finally whether or not it was already open on arrival.
 		If dbcon.State <> ConnectionState.Open Then dbcon.Open()
 		Try
@@ -167,7 +167,7 @@ Public Class FirstStep
 			Transferout_Header.LoadXml(TransferoutHeader)
 
 
-			DBH = Transferout_Header.DocumentElement.SelectSingleNode("//TransferOutCopy/TransferOut")
+			HeaderXmlNode = Transferout_Header.DocumentElement.SelectSingleNode("//TransferOutCopy/TransferOut")
 			'getting the detail table
 			step1 = "5"
 
@@ -182,7 +182,7 @@ Public Class FirstStep
 			Transferout_Detail = New XmlDocument
 			Transferout_Detail.LoadXml(TransferoutDetail)
 
-			DBDNL = Transferout_Detail.DocumentElement.SelectNodes("//TransferOutDetails/TransferOutDetail")
+			DetailXmlNodes = Transferout_Detail.DocumentElement.SelectNodes("//TransferOutDetails/TransferOutDetail")
 
 			Dim storeinfo As String
 			step1 = "6"
@@ -196,12 +196,12 @@ Public Class FirstStep
 				Throw New ApplicationException(storeinfo & "-ssp_GetStoreDetails4PrintOut")
 			End If
 			StoreXmlNode = StoreXmlDoc.SelectSingleNode("//StoreDetails/Store")
-			CT = Fennoren.Web.eshopaidTransferoutFormats.TransferoutHelper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", TOToStoreCode)
-			If CT.Contains("<StoreDetails>") Then
+			TStoreInfo = Fennoren.Web.eshopaidTransferoutFormats.TransferoutHelper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", TOToStoreCode)
+			If TStoreInfo.Contains("<StoreDetails>") Then
 				TStoreXmlDoc = New XmlDocument
-				TStoreXmlDoc.LoadXml(CT)
+				TStoreXmlDoc.LoadXml(TStoreInfo)
 			Else
-				Throw New ApplicationException(CT & "-ssp_GetStoreDetails4PrintOut")
+				Throw New ApplicationException(TStoreInfo & "-ssp_GetStoreDetails4PrintOut")
 			End If
 			TStoreXmlNode = TStoreXmlDoc.SelectSingleNode("//StoreDetails/Store")
 			step1 = "7"
@@ -331,16 +331,16 @@ Public Class FirstStep
 			'**************************************************
 			'printing details
 			'**************************************************
-			Dim nodedbdnl As XmlNode
+			Dim DetailXmlNode As XmlNode
 			Dim Name As String
 			Dim nameLines, firstInd, chunkLength As Integer
 			step1 = "11"
 			' chunkLength is the number of characters of a product name on each wrapped line.
 			chunkLength = 14
-			For Each nodedbdnl In DBDNL
+			For Each DetailXmlNode In DetailXmlNodes
 
 				firstInd = 0
-				Name = nodedbdnl.Attributes("ProductName").Value
+				Name = DetailXmlNode.Attributes("ProductName").Value
 
 				' Number of 14-character lines the name needs. For example, a 30-character
 				' name gives Ceiling(30 / 14) = 3.
@@ -365,9 +365,9 @@ Public Class FirstStep
 								If Name.Length Mod chunkLength = 0 Then
 									HeaderString = ""
 									HeaderString = LTrim(Name.Substring(firstInd, chunkLength)).PadRight(15)
-									HeaderString += nodedbdnl.Attributes("Quantity").Value.ToString.PadLeft(3)
-									HeaderString += nodedbdnl.Attributes("EANCode").Value.ToString.PadLeft(14)
-									HeaderString += nodedbdnl.Attributes("MRPTotal").Value.ToString.PadLeft(8)
+									HeaderString += DetailXmlNode.Attributes("Quantity").Value.ToString.PadLeft(3)
+									HeaderString += DetailXmlNode.Attributes("EANCode").Value.ToString.PadLeft(14)
+									HeaderString += DetailXmlNode.Attributes("MRPTotal").Value.ToString.PadLeft(8)
 									streamWriter.WriteLine(HeaderString)
 									firstInd = firstInd + chunkLength
 								Else
@@ -388,9 +388,9 @@ Public Class FirstStep
 							' the Qty column lines up.
 							lastChunkLength = Name.Length Mod chunkLength
 							HeaderString = LTrim(Name.Substring(Name.Length - lastChunkLength, lastChunkLength)).PadRight(15)
-							HeaderString += nodedbdnl.Attributes("Quantity").Value.ToString.PadLeft(3)
-							HeaderString += nodedbdnl.Attributes("EANCode").Value.ToString.PadLeft(14)
-							HeaderString += nodedbdnl.Attributes("MRPTotal").Value.ToString.PadLeft(8)
+							HeaderString += DetailXmlNode.Attributes("Quantity").Value.ToString.PadLeft(3)
+							HeaderString += DetailXmlNode.Attributes("EANCode").Value.ToString.PadLeft(14)
+							HeaderString += DetailXmlNode.Attributes("MRPTotal").Value.ToString.PadLeft(8)
 							streamWriter.WriteLine(HeaderString)
 						End Try
 					Next
@@ -399,9 +399,9 @@ Public Class FirstStep
 					' Names of 14 characters or fewer fit on one line, padded to the
 					' 15-character name column.
 					HeaderString = Name.PadRight(15)
-					HeaderString += nodedbdnl.Attributes("Quantity").Value.ToString.PadLeft(3)
-					HeaderString += nodedbdnl.Attributes("EANCode").Value.ToString.PadLeft(14)
-					HeaderString += nodedbdnl.Attributes("MRPTotal").Value.ToString.PadLeft(8)
+					HeaderString += DetailXmlNode.Attributes("Quantity").Value.ToString.PadLeft(3)
+					HeaderString += DetailXmlNode.Attributes("EANCode").Value.ToString.PadLeft(14)
+					HeaderString += DetailXmlNode.Attributes("MRPTotal").Value.ToString.PadLeft(8)
 					streamWriter.WriteLine(HeaderString)
 				End If
 			Next
@@ -409,11 +409,11 @@ Public Class FirstStep
 			streamWriter.WriteLine("")
 			HeaderString = ""
 			HeaderString = "Total".PadRight(15)
-			HeaderString += DBH.Attributes("NetQuantity").Value.ToString.PadLeft(3)
+			HeaderString += HeaderXmlNode.Attributes("NetQuantity").Value.ToString.PadLeft(3)
 
 			' 22 = 14 + 8, the barcode and MRPTotal widths combined, so MRPValue is
 			' right-aligned under MRPTotal.
-			HeaderString += DBH.Attributes("MRPValue").Value.ToString.PadLeft(22)
+			HeaderString += HeaderXmlNode.Attributes("MRPValue").Value.ToString.PadLeft(22)
 			streamWriter.WriteLine(HeaderString)
 
 			streamWriter.WriteLine("")
