@@ -131,7 +131,7 @@ Public Class FirstStep
 		Dim MaxLenghLine As String = "----------------------------------------"
 		Dim HeaderString As String = ""
 		Dim step1 As String = "1"
-		Dim result As Object = "1"
+		Dim result As String = "1"
 
 		Dim dbcon As System.Data.Common.DbConnection = Fennoren.Web.Help.Helper.GetConnection
 
@@ -365,9 +365,9 @@ Public Class FirstStep
 								If Name.Length Mod chunkLength = 0 Then
 									HeaderString = ""
 									HeaderString = LTrim(Name.Substring(firstInd, chunkLength)).PadRight(15)
-									HeaderString += DetailXmlNode.Attributes("Quantity").Value.ToString.PadLeft(3)
-									HeaderString += DetailXmlNode.Attributes("EANCode").Value.ToString.PadLeft(14)
-									HeaderString += DetailXmlNode.Attributes("MRPTotal").Value.ToString.PadLeft(8)
+									HeaderString += DetailXmlNode.Attributes("Quantity").Value.PadLeft(3)
+									HeaderString += DetailXmlNode.Attributes("EANCode").Value.PadLeft(14)
+									HeaderString += DetailXmlNode.Attributes("MRPTotal").Value.PadLeft(8)
 									streamWriter.WriteLine(HeaderString)
 									firstInd = firstInd + chunkLength
 								Else
@@ -388,9 +388,9 @@ Public Class FirstStep
 							' the Qty column lines up.
 							lastChunkLength = Name.Length Mod chunkLength
 							HeaderString = LTrim(Name.Substring(Name.Length - lastChunkLength, lastChunkLength)).PadRight(15)
-							HeaderString += DetailXmlNode.Attributes("Quantity").Value.ToString.PadLeft(3)
-							HeaderString += DetailXmlNode.Attributes("EANCode").Value.ToString.PadLeft(14)
-							HeaderString += DetailXmlNode.Attributes("MRPTotal").Value.ToString.PadLeft(8)
+							HeaderString += DetailXmlNode.Attributes("Quantity").Value.PadLeft(3)
+							HeaderString += DetailXmlNode.Attributes("EANCode").Value.PadLeft(14)
+							HeaderString += DetailXmlNode.Attributes("MRPTotal").Value.PadLeft(8)
 							streamWriter.WriteLine(HeaderString)
 						End Try
 					Next
@@ -399,9 +399,9 @@ Public Class FirstStep
 					' Names of 14 characters or fewer fit on one line, padded to the
 					' 15-character name column.
 					HeaderString = Name.PadRight(15)
-					HeaderString += DetailXmlNode.Attributes("Quantity").Value.ToString.PadLeft(3)
-					HeaderString += DetailXmlNode.Attributes("EANCode").Value.ToString.PadLeft(14)
-					HeaderString += DetailXmlNode.Attributes("MRPTotal").Value.ToString.PadLeft(8)
+					HeaderString += DetailXmlNode.Attributes("Quantity").Value.PadLeft(3)
+					HeaderString += DetailXmlNode.Attributes("EANCode").Value.PadLeft(14)
+					HeaderString += DetailXmlNode.Attributes("MRPTotal").Value.PadLeft(8)
 					streamWriter.WriteLine(HeaderString)
 				End If
 			Next
@@ -409,11 +409,11 @@ Public Class FirstStep
 			streamWriter.WriteLine("")
 			HeaderString = ""
 			HeaderString = "Total".PadRight(15)
-			HeaderString += HeaderXmlNode.Attributes("NetQuantity").Value.ToString.PadLeft(3)
+			HeaderString += HeaderXmlNode.Attributes("NetQuantity").Value.PadLeft(3)
 
 			' 22 = 14 + 8, the barcode and MRPTotal widths combined, so MRPValue is
 			' right-aligned under MRPTotal.
-			HeaderString += HeaderXmlNode.Attributes("MRPValue").Value.ToString.PadLeft(22)
+			HeaderString += HeaderXmlNode.Attributes("MRPValue").Value.PadLeft(22)
 			streamWriter.WriteLine(HeaderString)
 
 			streamWriter.WriteLine("")
@@ -489,6 +489,6 @@ Public Class FirstStep
 			If Not fs Is Nothing Then fs.Close()
 			If Not dbcon Is Nothing Then dbcon.Close()
 		End Try
-		Return result.ToString
+		Return result
 	End Function
 End Class
