@@ -128,7 +128,7 @@ Public Class FirstStep
 		TStoreXmlDoc = Nothing
 		TStoreXmlNode = Nothing
 		Dim CompanyLength As Integer = 40
-		Dim MaxLenghLine As String = "----------------------------------------"
+		Dim MaxLengthLine As String = "----------------------------------------"
 		Dim HeaderString As String = ""
 		Dim step1 As String = "1"
 		Dim result As String = "1"
@@ -307,7 +307,7 @@ Public Class FirstStep
 
 			step1 = "9"
 			HeaderString = ""
-			' The widths 10 + 10 + 8 + 12 add up to 40, the width of MaxLenghLine. PadRight
+			' The widths 10 + 10 + 8 + 12 add up to 40, the width of MaxLengthLine. PadRight
 			' never truncates, so longer values push the line past 40.
 			HeaderString = "TONumber:".PadRight(10)
 			HeaderString += TONumber.PadRight(10)
@@ -315,7 +315,7 @@ Public Class FirstStep
 			HeaderString += Fennoren.Web.Help.Helper.Format2MMDDYYYY(TODate).PadRight(12)
 			streamWriter.WriteLine(HeaderString)
 			streamWriter.WriteLine("")
-			streamWriter.WriteLine(MaxLenghLine)
+			streamWriter.WriteLine(MaxLengthLine)
 
 			step1 = "10"
 			HeaderString = ""
@@ -326,7 +326,7 @@ Public Class FirstStep
 			HeaderString += "BarCode".PadLeft(14)
 			HeaderString += "MRPTotal".PadLeft(8)
 			streamWriter.WriteLine(HeaderString)
-			streamWriter.WriteLine(MaxLenghLine)
+			streamWriter.WriteLine(MaxLengthLine)
 
 			'**************************************************
 			'printing details
@@ -405,7 +405,7 @@ Public Class FirstStep
 					streamWriter.WriteLine(HeaderString)
 				End If
 			Next
-			streamWriter.WriteLine(MaxLenghLine)
+			streamWriter.WriteLine(MaxLengthLine)
 			streamWriter.WriteLine("")
 			HeaderString = ""
 			HeaderString = "Total".PadRight(15)
