@@ -306,7 +306,6 @@ Public Class FirstStep
 			'**************************************************
 
 			step1 = "9"
-			HeaderString = ""
 			' The widths 10 + 10 + 8 + 12 add up to 40, the width of MaxLengthLine. PadRight
 			' never truncates, so longer values push the line past 40.
 			HeaderString = "TONumber:".PadRight(10)
@@ -354,7 +353,6 @@ Public Class FirstStep
 					For Tstep = 1 To nameLines
 						Try
 							If Tstep <> nameLines Then
-								HeaderString = ""
 								' LTrim drops any space at a chunk boundary, so a continuation
 								' line does not start indented.
 								HeaderString = LTrim(Name.Substring(firstInd, chunkLength))
@@ -363,7 +361,6 @@ Public Class FirstStep
 							ElseIf Tstep = nameLines Then
 								'print name and Qty
 								If Name.Length Mod chunkLength = 0 Then
-									HeaderString = ""
 									HeaderString = LTrim(Name.Substring(firstInd, chunkLength)).PadRight(15)
 									HeaderString += DetailXmlNode.Attributes("Quantity").Value.PadLeft(3)
 									HeaderString += DetailXmlNode.Attributes("EANCode").Value.PadLeft(14)
@@ -371,7 +368,6 @@ Public Class FirstStep
 									streamWriter.WriteLine(HeaderString)
 									firstInd = firstInd + chunkLength
 								Else
-									HeaderString = ""
 									' When the last chunk is shorter than 14,
 									' Substring(firstInd, chunkLength) throws here. The Catch below
 									' then writes the remainder together with the item values.
@@ -381,7 +377,6 @@ Public Class FirstStep
 								End If
 							End If
 						Catch ex As Exception
-							HeaderString = ""
 							Dim lastChunkLength As Integer
 							' The remainder is the final Length Mod 14 characters. For a
 							' 30-character name that is the last 2 characters, padded to 15 so
@@ -395,7 +390,6 @@ Public Class FirstStep
 						End Try
 					Next
 				Else
-					HeaderString = ""
 					' Names of 14 characters or fewer fit on one line, padded to the
 					' 15-character name column.
 					HeaderString = Name.PadRight(15)
@@ -407,7 +401,6 @@ Public Class FirstStep
 			Next
 			streamWriter.WriteLine(MaxLengthLine)
 			streamWriter.WriteLine("")
-			HeaderString = ""
 			HeaderString = "Total".PadRight(15)
 			HeaderString += HeaderXmlNode.Attributes("NetQuantity").Value.PadLeft(3)
 
